@@ -8,12 +8,19 @@ Public Class MuehleExtTests
     Implements IDisposable
 
     Private ReadOnly Home As String = Directory.CreateTempSubdirectory("muehle").FullName
+    Private ReadOnly Played As String = Path.Combine(Home, "played.raw")
     Private ReadOnly Started As New List(Of Process)
     Private Lang As String = "de_DE.UTF-8"
+    Private Bin As String = CStr(AppContext.GetData("ExtDir"))
+
+    ' ALSA's default PCM writes what is played to a file, so that it can be read back.
+    Public Sub New()
+        File.WriteAllText(Path.Combine(Home, ".asoundrc"), $"pcm.!default {{ type file slave.pcm null file ""{Played}"" format raw }}")
+    End Sub
 
     Private Function Start(ByVal Exe As String, ParamArray Args() As String) As Process
         Dim Info As New ProcessStartInfo("mono")
-        Info.ArgumentList.Add(Path.Combine(CStr(AppContext.GetData("ExtDir")), Exe))
+        Info.ArgumentList.Add(Path.Combine(Bin, Exe))
         For Each Arg In Args : Info.ArgumentList.Add(Arg) : Next
         Info.Environment("HOME") = Home
         Info.Environment("LANG") = Lang
@@ -62,10 +69,46 @@ Public Class MuehleExtTests
     End Sub
 
     <Fact>
-    Public Sub NoNoticeElsewhereButCntChkIsSavedAndTheChoiceCleared()
+    Public Sub NoNoticeElsewhereButCntChkIsSaved()
         Dim Game = Start("Game.exe", "3")
         Assert.True(Game.WaitForExit(20000), "a notice showed")
         Assert.Contains("CntChk", Registry())
+    End Sub
+
+    <Fact>
+    Public Sub PlaysTheChosenSoundAndUsesUpTheChoice()
+        ' A copy of the build output whose sounds tell the numbers apart: each sample of NNN_audio is N.
+        Dim Copy = Path.Combine(Home, "bin")
+        For Each Name In Directory.GetFiles(Bin, "*", SearchOption.AllDirectories)
+            Dim Target = Path.Combine(Copy, Path.GetRelativePath(Bin, Name))
+            Directory.CreateDirectory(Path.GetDirectoryName(Target))
+            File.Copy(Name, Target)
+        Next
+        Bin = Copy
+        Dim Wav() As Byte = Nothing
+        For N = 1 To 16
+            Dim Sound = Path.Combine(Bin, "Media", $"{N:000}_audio")
+            Wav = File.ReadAllBytes(Sound)
+            Array.Fill(Wav, CByte(N), 44, Wav.Length - 44)
+            File.WriteAllBytes(Sound, Wav)
+        Next
+
+        Dim Game = Start("Game.exe", "12")
+        Assert.True(Game.WaitForExit(20000))
+        Assert.Equal(Enumerable.Repeat(CByte(12), Wav.Length - 44), File.ReadAllBytes(Played))
+
+        File.Delete(Played)
+        Dim Ext = Start("MuehleExt.exe")
+        Assert.True(Ext.WaitForExit(20000))
+        Assert.False(File.Exists(Played), "the choice was not cleared")
+    End Sub
+
+    <Fact>
+    Public Sub NumberOutsideOneToSixteenIsClearedAndPlaysNothing()
+        Dim Game = Start("Game.exe", "17")
+        Assert.True(Game.WaitForExit(20000))
+        Assert.Equal(0, Game.ExitCode)
+        Assert.False(File.Exists(Played))
         Assert.DoesNotContain("name=""Sound""", Registry())
     End Sub
 
