@@ -1,6 +1,3 @@
-Imports System.IO
-Imports Xunit
-
 ' Main ends with End, which ends its process, so each test starts the built program under mono
 ' as a child process, with a fresh HOME so that Mono's registry starts empty. The game's stand-in
 ' (stubs/Game) chooses a sound as the game does and starts MuehleExt.exe.
